@@ -227,7 +227,7 @@ Partial Public Class MainWindow
                 bmpResized.Save(sFolder & "\" & sFilename, gImgType)
                 ' Only files that loaded, resized and saved reach this point. Any exception skips
                 ' the file and the loop moves on.
-                Threading.Interlocked.Increment(gCount)
+                Interlocked.Increment(gCount)
                 ' This is written from worker threads, and the status timer copies it to the label
                 ' every 250 ms.
                 gstrStatus = gCount.ToString & " of " & gThreadFiles.ToString & " files completed " + listFiles(index) + " " + sFolder + "\" + sFilename
