@@ -4,12 +4,12 @@ Option Explicit On
 
 <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced),  _
  Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "10.0.0.0")>  _
-Partial Friend NotInheritable Class MySettings
+Partial Friend NotInheritable Class AppSettings
     Inherits Global.System.Configuration.ApplicationSettingsBase
     
-    Private Shared defaultInstance As MySettings = CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New MySettings()),MySettings)
+    Private Shared defaultInstance As AppSettings = CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New AppSettings()),AppSettings)
     
-    Public Shared ReadOnly Property [Default]() As MySettings
+    Public Shared ReadOnly Property [Default]() As AppSettings
         Get
             Return defaultInstance
         End Get
