@@ -224,6 +224,8 @@ Partial Public Class MainWindow
                 End If
 
                 Dim bmpResized As Bitmap = ImageTools.ResizeBitmap(bmpSrc, iWidth, iHeight, gResizeType, gMaintainAsp)
+                ' New Bitmap(path) keeps the file locked until disposed, and the save below replaces it.
+                bmpSrc.Dispose()
                 bmpResized.Save(sFolder & "\" & sFilename, gImgType)
                 ' Only files that loaded, resized and saved reach this point. Any exception skips
                 ' the file and the loop moves on.
@@ -245,19 +247,19 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Splits on every dot. The text after the last dot goes to the third argument, and the rest,
-    ''' rejoined with dots, goes to the second. "a.b.jpg" gives "a.b" and "jpg". A name with no dot
-    ''' puts the whole string in the third argument and leaves the second empty.
+    ''' Splits on every backslash. The text after the last backslash goes to sFileName, and the rest,
+    ''' rejoined with backslashes, goes to sFolder. "C:\pics\a.jpg" gives "C:\pics" and "a.jpg". A
+    ''' path with no backslash puts the whole string in sFileName and leaves sFolder empty.
     ''' </summary>
-    Private Sub GetFolderFilename(ByVal cFileName As String, ByRef sFileName As String, ByRef sFolder As String)
-        Dim sArray As String() = cFileName.Split(".")
-        sFolder = sArray(sArray.Length - 1)
-        sFileName = String.Empty
+    Private Sub GetFolderFilename(ByVal cFileName As String, ByRef sFolder As String, ByRef sFileName As String)
+        Dim sArray As String() = cFileName.Split("\")
+        sFileName = sArray(sArray.Length - 1)
+        sFolder = String.Empty
         For iCnt = 0 To sArray.Length - 2
             If iCnt = sArray.Length - 2 Then
-                sFileName = sFileName & sArray(iCnt)
+                sFolder = sFolder & sArray(iCnt)
             Else
-                sFileName = sFileName & sArray(iCnt) & "."
+                sFolder = sFolder & sArray(iCnt) & "\"
             End If
         Next
     End Sub
