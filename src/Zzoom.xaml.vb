@@ -12,7 +12,8 @@ Public NotInheritable Class Zzoom
         Set(ByVal value As System.Drawing.Bitmap)
             mBitmap = value
             Dim ms As New System.IO.MemoryStream()
-            mBitmap.Save(ms, mBitmap.RawFormat)
+            ' PNG has an encoder for every bitmap, also one made in memory, and loses nothing.
+            mBitmap.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
             ' Rewind, because Save leaves the stream position at the end.
             ms.Position = 0
             mBitmapImage = New BitmapImage()
