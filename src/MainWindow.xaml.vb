@@ -131,9 +131,12 @@ Partial Public Class MainWindow
                     gCurFile = CType(oDlg, OpenFileDialog).FileName
                     oStrm = CType(oDlg, OpenFileDialog).OpenFile()
                     oStrm.Position = 0
-                    oBmp = New Bitmap(oStrm)
-                    ' bmpMag keeps the opened bitmap as the source for every later preview
-                    ' re-render and for the input magnifier.
+                    ' A Bitmap made from a stream needs it for its whole life, so bmpMag keeps a
+                    ' copy, which outlives the stream closed below. It is the source for every
+                    ' later preview re-render and for the input magnifier.
+                    Using bmpFile As New Bitmap(oStrm)
+                        oBmp = New Bitmap(bmpFile)
+                    End Using
                     bmpMag = oBmp
                     gOrigWidth = oBmp.Width
                     gOrigHeight = oBmp.Height
@@ -321,8 +324,11 @@ Partial Public Class MainWindow
 
         memStrm.Position = 0
         ' This is decoded from the encoded bytes rather than from bmpDest, so the output magnifier
-        ' shows the chosen format's compression result.
-        bmpMagOut = CType(Bitmap.FromStream(memStrm), Bitmap)
+        ' shows the chosen format's compression result. It is copied, because the decoded bitmap
+        ' needs its stream, which is closed below.
+        Using bmpDecoded As System.Drawing.Image = Bitmap.FromStream(memStrm)
+            bmpMagOut = New Bitmap(bmpDecoded)
+        End Using
         memStrm.Close()
 
     End Sub
