@@ -62,8 +62,8 @@ Partial Public Class MainWindow
     Private Sub Window_Closing(sender As System.Object, e As CancelEventArgs) Handles MyBase.Closing
         ' Stops the timer so no further ticks marshal status updates while the window closes.
         FstatTimer.Stop()
-        AppSettings.Default.gImgHeight = HeightBox.Text
-        AppSettings.Default.gImgWidth = WidthBox.Text
+        AppSettings.Default.gImgHeight = gHeight
+        AppSettings.Default.gImgWidth = gWidth
         AppSettings.Default.gImgFormat = gImgType
         AppSettings.Default.gImgOptOnly = gOptOnly
         AppSettings.Default.gImgMaintainAsp = gMaintainAsp
@@ -283,9 +283,9 @@ Partial Public Class MainWindow
 
     Private Sub ProcessBitMap(ByVal bmpSrc As System.Drawing.Image)
 
-        'validate our string
-        Dim iWidth As Integer = CType(WidthBox.Text, UInteger)
-        Dim iHeight As Integer = CType(HeightBox.Text, UInteger)
+        ' The last positive size typed, so an empty or zero box keeps it.
+        Dim iWidth As Integer = gWidth
+        Dim iHeight As Integer = gHeight
         ' Optimize only keeps the loaded image's own size, so only the format and encoding change.
         If gOptOnly Then
             iWidth = bmpMag.Width
@@ -446,8 +446,8 @@ Partial Public Class MainWindow
         Dim iTemp As Integer = 0
         Try
             iTemp = CType(WidthBox.Text, Integer)
-            ' Zero, empty or unparseable text keeps the last positive width. Bulk runs use this
-            ' value, while the preview reads the box text itself.
+            ' Zero, empty or unparseable text keeps the last positive width. Bulk runs, the
+            ' preview and the saved settings use this value.
             If (iTemp > 0) Then gWidth = iTemp
 
 
