@@ -230,6 +230,7 @@ Partial Public Class MainWindow
                 ' New Bitmap(path) keeps the file locked until disposed, and the save below replaces it.
                 bmpSrc.Dispose()
                 bmpResized.Save(sFolder & "\" & sFilename, gImgType)
+                bmpResized.Dispose()
                 ' Only files that loaded, resized and saved reach this point. Any exception skips
                 ' the file and the loop moves on.
                 Interlocked.Increment(gCount)
