@@ -498,22 +498,22 @@ Partial Public Class MainWindow
         End If
         ' This already runs on the UI thread, so the new mode shows without waiting for the next
         ' timer tick.
-        AdvanceTimeHandler()
+        ShowStatus()
 
     End Sub
     Private Sub onTimeChanged(sender As System.Object, e As System.Timers.ElapsedEventArgs) Handles FstatTimer.Elapsed
-        Dim del As UiRefreshHandler = New UiRefreshHandler(AddressOf AdvanceTimeHandler)
+        Dim del As UiRefreshHandler = New UiRefreshHandler(AddressOf ShowStatus)
         ' Elapsed fires on a thread-pool thread, so the label is updated through the dispatcher.
         Dispatcher.Invoke(del, New Object() {})
     End Sub
-    Private Sub AdvanceTimeHandler()
+    Private Sub ShowStatus()
         StatusLabel.Content = gstrStatus
     End Sub
     Private Sub ThreadCount_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles ThreadCountCombo.SelectionChanged
         gThreadCount = CType(ThreadCountCombo.SelectedIndex + 1, Integer)
     End Sub
 
-    Private Sub Window_Drop(sender As System.Object, e As System.Windows.DragEventArgs) Handles OpenButton.Drop
+    Private Sub OpenButton_Drop(sender As System.Object, e As System.Windows.DragEventArgs) Handles OpenButton.Drop
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             Dim arrList As String() = CType(e.Data.GetData(DataFormats.FileDrop, True), String())
             ' A drop always takes the bulk path, even for a single file.
@@ -523,7 +523,7 @@ Partial Public Class MainWindow
     End Sub
 
 
-    Private Sub menuItemOpenFile_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles SaveButton.Click
+    Private Sub SaveButton_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles SaveButton.Click
         ' Runs the worker synchronously on the UI thread with the current settings, so the window
         ' waits until the one file is written.
         If File.Exists(gCurFile) Then ProcessBulkFilesThread(New String() {gCurFile})
