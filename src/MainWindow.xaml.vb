@@ -128,8 +128,8 @@ Partial Public Class MainWindow
 
                     Dim oBmp As Bitmap
                     Dim oStrm As Stream
-                    gCurFile = CType(oDlg, OpenFileDialog).FileName
-                    oStrm = CType(oDlg, OpenFileDialog).OpenFile()
+                    gCurFile = .FileName
+                    oStrm = .OpenFile()
                     oStrm.Position = 0
                     ' A Bitmap made from a stream needs it for its whole life, so bmpMag keeps a
                     ' copy, which outlives the stream closed below. It is the source for every
@@ -359,7 +359,7 @@ Partial Public Class MainWindow
                 gResizeType = ImageKind.Jpeg
         End Select
         ' Re-renders the preview in the new format when an image is loaded.
-        If Not bmpMag Is Nothing Then ProcessBitMap(CType(bmpMag, System.Drawing.Image))
+        If Not bmpMag Is Nothing Then ProcessBitMap(bmpMag)
 
     End Sub
 
@@ -429,7 +429,7 @@ Partial Public Class MainWindow
     Private Sub chkOptimizeOnly_Checked(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles OptimizeOnlyCheck.Checked, OptimizeOnlyCheck.Unchecked
         gOptOnly = CType(OptimizeOnlyCheck.IsChecked, Boolean)
         ShowResizeControls()
-        If bmpMag IsNot Nothing Then ProcessBitMap(CType(bmpMag, System.Drawing.Image))
+        If bmpMag IsNot Nothing Then ProcessBitMap(bmpMag)
     End Sub
     Private Sub ShowResizeControls()
         Dim bShow As Boolean = Not (gOptOnly)
@@ -441,7 +441,7 @@ Partial Public Class MainWindow
     End Sub
     Private Sub chkMaintainAsp_Checked(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles MaintainAspectCheck.Unchecked, MaintainAspectCheck.Checked
         gMaintainAsp = CType(MaintainAspectCheck.IsChecked, Boolean)
-        If Not bmpMag Is Nothing Then ProcessBitMap(CType(bmpMag, System.Drawing.Image))
+        If Not bmpMag Is Nothing Then ProcessBitMap(bmpMag)
     End Sub
     Private Sub txbWidth_TextChanged(sender As System.Object, e As System.Windows.Controls.TextChangedEventArgs) Handles WidthBox.TextChanged
         Dim iTemp As Integer = 0
@@ -510,7 +510,7 @@ Partial Public Class MainWindow
         StatusLabel.Content = gstrStatus
     End Sub
     Private Sub ThreadCount_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles ThreadCountCombo.SelectionChanged
-        gThreadCount = CType(ThreadCountCombo.SelectedIndex + 1, Integer)
+        gThreadCount = ThreadCountCombo.SelectedIndex + 1
     End Sub
 
     Private Sub OpenButton_Drop(sender As System.Object, e As System.Windows.DragEventArgs) Handles OpenButton.Drop
@@ -530,10 +530,10 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub txbWidth_LostFocus(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles WidthBox.LostFocus
-        If bmpMag IsNot Nothing Then ProcessBitMap(CType(bmpMag, System.Drawing.Image))
+        If bmpMag IsNot Nothing Then ProcessBitMap(bmpMag)
     End Sub
 
     Private Sub txbHeight_LostFocus(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles HeightBox.LostFocus
-        If bmpMag IsNot Nothing Then ProcessBitMap(CType(bmpMag, System.Drawing.Image))
+        If bmpMag IsNot Nothing Then ProcessBitMap(bmpMag)
     End Sub
 End Class
