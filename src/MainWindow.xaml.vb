@@ -34,7 +34,6 @@ Partial Public Class MainWindow
 
     Dim bmpMag As Bitmap
     Dim bmpMagOut As Bitmap
-    Dim bmpZoom As Bitmap
 
     Dim WithEvents FmagIn As MagnifierWindow = New MagnifierWindow
     Dim WithEvents FmagOut As MagnifierWindow = New MagnifierWindow
@@ -419,11 +418,6 @@ Partial Public Class MainWindow
                 FmagOut.ShowRegion(New System.Drawing.Point(CInt(oPos.X), CInt(oPos.Y)), New System.Drawing.Point(CInt(oPos.X + 50), CInt(oPos.Y + 50)))
                 FmagIn.ShowRegion(New System.Drawing.Point(CInt(oPos.X * dRatioX), CInt(oPos.Y * dRatioY)), New System.Drawing.Point(CInt(oPos.X * dRatioX + 50 * dRatioX), CInt(oPos.Y * dRatioY + 50 * dRatioY)))
         End Select
-    End Sub
-
-    Private Sub Image_MouseWheel(sender As System.Object, e As System.Windows.Input.MouseWheelEventArgs) Handles InputImage.MouseWheel, OutputImage.MouseWheel
-        Dim bmpTemp As Bitmap = bmpZoom
-        bmpTemp = Nothing
     End Sub
 
     Private Sub chkOptimizeOnly_Checked(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles OptimizeOnlyCheck.Checked, OptimizeOnlyCheck.Unchecked
